@@ -39,6 +39,15 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("System.Data.SqlClient")>  _
+        Public ReadOnly Property DbProvider() As String
+            Get
+                Return CType(Me("DbProvider"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
