@@ -61,11 +61,10 @@ Public Class Pc
         Get
             Dim db As Library.DataBase
             Dim dbProfile As Common.Library.DbProfile = myPc.Miridor.DbProfiles.DefaultDbProfile
-            ' Find returns Nothing when no server or database matches the default profile, and the
-            ' next access then throws.
+            ' Nothing when no server or database matches the default profile.
             Dim sqlServer As Library.SqlServer = myPc.SqlServers.Find(Function(s) s.Name = dbProfile.Server)
-            db = sqlServer.DataBases.Find(Function(d) d.Name = dbProfile.Database)
-            Return db.Version
+            db = sqlServer?.DataBases.Find(Function(d) d.Name = dbProfile.Database)
+            Return db?.Version
         End Get
     End Property
 

@@ -5,8 +5,8 @@ Public Class PcTests
     Private ReadOnly checkComponent As Object = CreateObject("Miridor.Check")
 
     Shared Sub New()
-        ' Under the test runner Mono reads no App.config for My.Settings: set DbProvider as the example's does.
-        Dim settings As Object = GetType(Miridor.Check.Com.Pc).Assembly.GetType("Miridor.Check.Com.My.MySettings").GetProperty("Default").GetValue(Nothing)
+        ' Mono reads no App.config for My.Settings under the test runner.
+        Dim settings As Object = Type.GetType("Miridor.Check.Com.My.MySettings, MiridorCheckCom").GetProperty("Default").GetValue(Nothing)
         settings("DbProvider") = "Mono.Data.Sqlite"
     End Sub
 
@@ -47,6 +47,13 @@ Public Class PcTests
     <Fact>
     Public Sub DbVersionIsTheVersionOfTheDefaultProfile()
         Assert.Equal("5.1", checkComponent.DbVersion)
+        Dim profiles As String = IO.File.ReadAllText(Folder & "DbProfiles.xml")
+        IO.File.WriteAllText(Folder & "DbProfiles.xml", profiles.Replace("""Main""/", """New""/"))
+        Try
+            Assert.Null(checkComponent.DbVersion)
+        Finally
+            IO.File.WriteAllText(Folder & "DbProfiles.xml", profiles)
+        End Try
     End Sub
 
     <Fact>

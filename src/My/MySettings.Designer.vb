@@ -41,7 +41,6 @@ Namespace My
         End Property
         
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
-         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("System.Data.SqlClient")>  _
         Public ReadOnly Property DbProvider() As String
             Get
